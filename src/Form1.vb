@@ -273,33 +273,36 @@ Public Class Form1
 
     Public Sub TriggerDownload(ByVal clientID As Integer)
         'Triggers file downloads for all clients until all files are processed
-        If curFile > Files.Count Then
+        ' Completions arrive on thread-pool threads together, so one at a time hands out curFile.
+        SyncLock Files
+            If curFile > Files.Count Then
 
-            'Check to see if all clients are done
-            Dim Counter As Long
-            For Counter = 0 To 7
-                ' Slots not yet created are Nothing; a busy client will call back here when it
-                ' finishes.
-                If Clients(Counter) IsNot Nothing AndAlso Clients(Counter).IsBusy Then Exit Sub
-            Next
+                'Check to see if all clients are done
+                Dim Counter As Long
+                For Counter = 0 To 7
+                    ' Slots not yet created are Nothing; a busy client will call back here when it
+                    ' finishes.
+                    If Clients(Counter) IsNot Nothing AndAlso Clients(Counter).IsBusy Then Exit Sub
+                Next
 
-            'If we have got here then all client processes are complete, so return
-            Me.Invoke(New TextboxEnable(AddressOf TextboxEnable_), True)
-            ' With fewer files than clients this can run more than once.
-            Me.Invoke(New ShowStatus(AddressOf ShowStatus_), "Ready")
-            Downloading = False
-        Else
+                'If we have got here then all client processes are complete, so return
+                Me.Invoke(New TextboxEnable(AddressOf TextboxEnable_), True)
+                ' With fewer files than clients this can run more than once.
+                Me.Invoke(New ShowStatus(AddressOf ShowStatus_), "Ready")
+                Downloading = False
+            Else
 
 
-            ' VB Collection indexes start at 1, hence curFile starting at 1.
-            Dim CurrentFileName As String = Files(curFile)
-            Dim CurrentFile() As String = CurrentFileName.Split("|")
-            CurrentFiles(clientID) = CurrentFile(0)
-            Clients(clientID).DownloadFileAsync(New Uri(CurrentFile(0)), CurrentFile(1), clientID + 1)
-            curFile += 1
-            ' 10 images processed, curFile 4, 10 pictures and 10 files gives 14 / 21 * 100 ≈ 66.7.
-            Me.Invoke(New UpdateProgress(AddressOf UpdateProgress_), ((ImagesProcessed + curFile) / (PicCount + Files.Count + 1)) * 100)
-        End If
+                ' VB Collection indexes start at 1, hence curFile starting at 1.
+                Dim CurrentFileName As String = Files(curFile)
+                Dim CurrentFile() As String = CurrentFileName.Split("|")
+                CurrentFiles(clientID) = CurrentFile(0)
+                Clients(clientID).DownloadFileAsync(New Uri(CurrentFile(0)), CurrentFile(1), clientID + 1)
+                curFile += 1
+                ' 10 images processed, curFile 4, 10 pictures and 10 files gives 14 / 21 * 100 ≈ 66.7.
+                Me.Invoke(New UpdateProgress(AddressOf UpdateProgress_), ((ImagesProcessed + curFile) / (PicCount + Files.Count + 1)) * 100)
+            End If
+        End SyncLock
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStart.Click
