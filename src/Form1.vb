@@ -52,6 +52,8 @@ Public Class Form1
     ''' </summary>
     Public Sub FileCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
         'Each time a file is completed
+        ' A failed download leaves an empty or partial file, which a later run would take as saved.
+        If e.Error IsNot Nothing Then System.IO.File.Delete(CurrentFiles(e.UserState - 1))
         TriggerDownload(e.UserState - 1)
     End Sub
 
@@ -108,7 +110,7 @@ Public Class Form1
             If Index = -1 Then Exit Do
 
             'Bug fix: If this image is a link rather than a thumbnail, don't include it
-            If Page.IndexOf("src=", Index) > Page.IndexOf(">", Index) Then Continue Do
+            If Page.IndexOf("src=", Index) = -1 OrElse Page.IndexOf("src=", Index) > Page.IndexOf(">", Index) Then Continue Do
 
             'Find the target URI of this link
             Index = Page.IndexOf("src=", Index) + 4
@@ -187,7 +189,7 @@ Public Class Form1
             If Index = -1 Then Exit Sub
 
             'Bug fix: If this URL is text rather than a link, don't include it
-            If Page.IndexOf("href=", Index) > Page.IndexOf(">", Index) Then Continue Do
+            If Page.IndexOf("href=", Index) = -1 OrElse Page.IndexOf("href=", Index) > Page.IndexOf(">", Index) Then Continue Do
 
             'Find the target URI of this link
             Index = Page.IndexOf("href=", Index) + 5
@@ -239,8 +241,9 @@ Public Class Form1
                 End If
             End If
             If (Host.Length + 2) <= Link.Length Then
-                If Link.Substring(0, Host.Length + 2) = Host & "/p" Then
-                    'This is a picture page link, handle the download
+                If Link.Substring(0, Host.Length + 2) = Host & "/p" AndAlso Not MirroredURIs.Contains(Link) Then
+                    'This is a picture page link, handle the download once though a thumbnail and its caption may both link it
+                    MirroredURIs.Add(Link, Link)
                     LoadImagePage(GalName, Link, SaveRoot)
                 End If
             End If
@@ -252,6 +255,7 @@ Public Class Form1
 
     Public Sub BeginDL(ByVal Data As ThreadStartData)
         Files.Clear()
+        MirroredURIs.Clear()
         ImagesProcessed = 0
         Me.Invoke(New TextboxEnable(AddressOf TextboxEnable_), False)
 
@@ -296,7 +300,7 @@ Public Class Form1
                 ' VB Collection indexes start at 1, hence curFile starting at 1.
                 Dim CurrentFileName As String = Files(curFile)
                 Dim CurrentFile() As String = CurrentFileName.Split("|")
-                CurrentFiles(clientID) = CurrentFile(0)
+                CurrentFiles(clientID) = CurrentFile(1)
                 Clients(clientID).DownloadFileAsync(New Uri(CurrentFile(0)), CurrentFile(1), clientID + 1)
                 curFile += 1
                 ' 10 images processed, curFile 4, 10 pictures and 10 files gives 14 / 21 * 100 ≈ 66.7.
@@ -345,7 +349,6 @@ Public Class Form1
     End Sub
 
     Private Sub btnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
-        folderPicker.ShowDialog()
-        txtRoot.Text = folderPicker.SelectedPath
+        If folderPicker.ShowDialog() = System.Windows.Forms.DialogResult.OK Then txtRoot.Text = folderPicker.SelectedPath
     End Sub
 End Class

@@ -13,6 +13,11 @@ Public Module GalleryServer
     ''' it as their first path segment.
     ''' </summary>
     Const PictureHost As String = "newimages.fotopic.net"
+    ''' <summary>
+    ''' Ends every page, as a site's footer does: a tag that begins like a link and an image
+    ''' without a source.
+    ''' </summary>
+    Const Footer As String = "<aside><img alt=''> Stand-in gallery</aside>"
 
     Sub Main(ByVal Args() As String)
         Start(CInt(Args(0)), Args(1))
@@ -56,7 +61,7 @@ Public Module GalleryServer
                 Body = Text.Encoding.UTF8.GetBytes(IndexPage(Pictures, Gallery, Number))
             ElseIf Path.StartsWith("/p") AndAlso Picture(Path.Substring(2), Pictures, Number) Then
                 Body = Text.Encoding.UTF8.GetBytes("<html><head><title>" & IO.Path.GetFileName(Pictures(Number - 1)) & " :: " & Gallery &
-                    "</title></head><body><img src=""/" & PictureHost & "/" & Number & """></body></html>")
+                    "</title></head><body><img src=""/" & PictureHost & "/" & Number & """>" & Footer & "</body></html>")
             ElseIf Path.StartsWith("/" & PictureHost & "/") AndAlso Picture(Path.Substring(PictureHost.Length + 2), Pictures, Number) Then
                 Body = File.ReadAllBytes(Pictures(Number - 1))
                 Context.Response.ContentType = "image/jpeg"
@@ -86,11 +91,13 @@ Public Module GalleryServer
         Dim Html As New Text.StringBuilder("<html><head><title>" & Gallery & "</title></head><body>" & vbLf)
         Html.Append("<p>| Showing " & Math.Min(First, Last) & " - " & Last & " of " & Pictures.Length & " pictures</p>" & vbLf)
         For Number As Integer = First To Last
-            Html.Append("<a href=""/p" & Number & """><img src=""/" & PictureHost & "/" & Number & """></a>" & vbLf)
+            ' The thumbnail and the caption both link the picture page.
+            Html.Append("<a href=""/p" & Number & """><img src=""/" & PictureHost & "/" & Number & """></a> <a href=""/p" & Number & """>" &
+                IO.Path.GetFileName(Pictures(Number - 1)) & "</a>" & vbLf)
         Next
         If Last < Pictures.Length Then
             Html.Append("<a href=""/index.html?page=" & (Page + 1) & """>Next --&gt;</a>" & vbLf)
         End If
-        Return Html.Append("</body></html>").ToString()
+        Return Html.Append(Footer & "</body></html>").ToString()
     End Function
 End Module
