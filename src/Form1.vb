@@ -309,7 +309,7 @@ Public Class Form1
         End SyncLock
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStart.Click
+    Private Sub btnStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStart.Click
         Dim Data As New ThreadStartData
         Data.URI = txtURI.Text
         Data.SaveRoot = txtRoot.Text
