@@ -3,7 +3,7 @@ Public Class Form1
     ''' <summary>
     ''' Crawl thread, aborted when the form closes.
     ''' </summary>
-    Private T As Threading.Thread
+    Private CrawlThread As Threading.Thread
 
     Dim urlRewrites As New Collection
     Dim MirroredURIs As New Collection
@@ -316,8 +316,8 @@ Public Class Form1
 
         ' The crawl blocks on network calls, so it runs off the UI thread and reaches controls
         ' through Invoke.
-        T = New Threading.Thread(AddressOf BeginDL)
-        T.Start(Data)
+        CrawlThread = New Threading.Thread(AddressOf BeginDL)
+        CrawlThread.Start(Data)
     End Sub
 
     Private Function ToSingleName(ByVal Name As String) As String
@@ -345,7 +345,7 @@ Public Class Form1
 
 
     Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        If Not T Is Nothing Then T.Abort()
+        If Not CrawlThread Is Nothing Then CrawlThread.Abort()
     End Sub
 
     Private Sub btnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
