@@ -207,9 +207,9 @@ Public Class Form1
             'Bug fix: a 'Next' symbol appears to prevent the links from being found unless we force this!
 
             'Find the end of the <a> block
-            Dim IndexTemp As Integer = Page.IndexOf(">", Index) + 1
-            Dim IndexTempEnd As Integer = Page.IndexOf("</a>", IndexTemp) - IndexTemp
-            Dim LinkText As String = Page.Substring(IndexTemp, IndexTempEnd)
+            Dim LinkTextStart As Integer = Page.IndexOf(">", Index) + 1
+            Dim LinkTextLength As Integer = Page.IndexOf("</a>", LinkTextStart) - LinkTextStart
+            Dim LinkText As String = Page.Substring(LinkTextStart, LinkTextLength)
 
             Dim Link As String = Page.Substring(Index, LinkEnd)
 
