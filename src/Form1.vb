@@ -248,7 +248,7 @@ Public Class Form1
                 End If
             End If
             ' 9 of 9 pictures gives 9 / 20 * 100 = 45, keeping the crawl under half the bar.
-            Me.Invoke(New UpdateProgress(AddressOf UpdateProgress_), ImagesProcessed / ((2 * (PicCount + 1))) * 100)
+            Me.Invoke(New UpdateProgress(AddressOf UpdateProgress_), ImagesProcessed / (2 * (PicCount + 1)) * 100)
 
         Loop
     End Sub
